@@ -114,10 +114,11 @@ Module mdVB21003
 
         bNoData = False
 
-        EinlesenProjekt()
-
         DA54E = PfadVB21003
         FileOpen(1, DA54E, OpenMode.Output)
+
+        EinlesenProjekt()
+        If bNoData Then Exit Sub
 
         Rcs.Open("SELECT Station FROM Q1;", DbE, CursorTypeEnum.adOpenStatic,
                                                 LockTypeEnum.adLockReadOnly)
@@ -126,8 +127,9 @@ Module mdVB21003
         ' Without stations in Q1 the newly created file is deleted again, and bNoData tells the
         ' caller nothing was produced.
         If sRb = 0 Then
-            MsgBox("Keine Daten für die Herstellung der REB VB 21.033-Datei",
+            MsgBox("Keine Daten für die Herstellung der REB VB 21.003-Datei",
                                                       MsgBoxStyle.Information, "TORVILIO-QPR-REB: Keine Daten")
+            Rcs.Close()
             FileClose(1)
             Kill(DA54E)
             bNoData = True
@@ -239,10 +241,10 @@ Module mdVB21003
                 S1 = myRight("          " & S1, 9)
                 SX(I1) = S1
                 S1 = ""
-                ' sFaktor comes from FormatNumber in the current culture, so this matches a zero
-                ' ProfilMenge only where the decimal separator is a comma. Such a station gets one
-                ' 54 record labelled "01" with no coordinates.
-                If sFaktor(I1) = "0,000" Then
+                ' sFaktor comes from FormatNumber in the current culture, so zero is formatted the
+                ' same way. A station with a zero ProfilMenge gets one 54 record labelled "01" with
+                ' no coordinates.
+                If sFaktor(I1) = FormatNumber(0, 3) Then
                     PrintLine(1, "54", TAB(3), SL(P), TAB(10), SX(I1), TAB(19), "01")
                 Else
                     ' EinlesenKoordinaten reads XE, BGO and BGU at the shared index I1, so it must
@@ -365,7 +367,7 @@ Module mdVB21003
         S7(1) = Trim(S7(1))
         If myLeft(S7(1), 1) = "-" And Len(S7(1)) < 5 And Len(S7(1)) > 0 Then
             S7(1) = myRight("0000" & myRight(S7(1), Len(S7(1)) - 1), 4)
-            S7(1) = "-" & Str(S7(1))
+            S7(1) = "-" & S7(1)
         ElseIf Len(S7(1)) < 4 And Len(S7(1)) > 0 Then
             S7(1) = myRight("0000" & S7(1), 4)
         End If
@@ -375,7 +377,7 @@ Module mdVB21003
         S7(2) = Trim(S7(2))
         If myLeft(S7(2), 1) = "-" And Len(S7(2)) < 5 And Len(S7(2)) > 0 Then
             S7(2) = myRight("0000" & myRight(S7(2), Len(S7(2)) - 1), 4)
-            S7(2) = "-" & Str(S7(2))
+            S7(2) = "-" & S7(2)
         ElseIf Len(S7(2)) < 4 And Len(S7(2)) > 0 Then
             S7(2) = myRight("0000" & S7(2), 4)
         End If
@@ -387,7 +389,7 @@ Module mdVB21003
         S7(3) = Trim(S7(3))
         If myLeft(S7(3), 1) = "-" And Len(S7(3)) < 5 And Len(S7(3)) > 0 Then
             S7(3) = myRight("0000" & myRight(S7(3), Len(S7(3)) - 1), 4)
-            S7(3) = "-" & Str(S7(3))
+            S7(3) = "-" & S7(3)
         ElseIf Len(S7(3)) < 4 And Len(S7(3)) > 0 Then
             S7(3) = myRight("0000" & S7(3), 4)
         End If
@@ -397,7 +399,7 @@ Module mdVB21003
         S7(4) = Trim(S7(4))
         If myLeft(S7(4), 1) = "-" And Len(S7(4)) < 5 And Len(S7(4)) > 0 Then
             S7(4) = myRight("0000" & myRight(S7(4), Len(S7(4)) - 1), 4)
-            S7(4) = "-" & Str(S7(4))
+            S7(4) = "-" & S7(4)
         ElseIf Len(S7(4)) < 4 And Len(S7(4)) > 0 Then
             S7(4) = myRight("0000" & S7(4), 4)
         End If
@@ -407,7 +409,7 @@ Module mdVB21003
         S7(5) = Trim(S7(5))
         If myLeft(S7(5), 1) = "-" And Len(S7(5)) < 5 And Len(S7(5)) > 0 Then
             S7(5) = myRight("0000" & myRight(S7(5), Len(S7(5)) - 1), 4)
-            S7(5) = "-" & Str(S7(5))
+            S7(5) = "-" & S7(5)
         ElseIf Len(S7(5)) < 4 And Len(S7(5)) > 0 Then
             S7(5) = myRight("0000" & S7(5), 4)
         End If

@@ -113,9 +113,10 @@ Module mdvb21033
         ' station records, and "99" last. bNoData is set when the file is deleted for lack of
         ' data.
         bNoData = False
-        EinlesenProjektOF()
         DA54OF = PfadVB21033
         FileOpen(1, DA54OF, OpenMode.Output)
+        EinlesenProjektOF()
+        If bNoData Then Exit Sub
         ' The Q1 row count sizes the per-station arrays below, which are indexed by station
         ' number.
         Rcs.Open("SELECT Station FROM Q1;", DbE, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
@@ -224,10 +225,10 @@ Module mdvb21033
                 End If
                 S1 = myRight("          " & S1, 9)
                 SX(I1) = S1
-                ' With three decimals and a comma decimal separator, FormatNumber gives "0,000"
-                ' for zero. A zero quantity writes a "54" record with only the label "01" and no
+                ' sFaktor comes from FormatNumber in the current culture, so zero is formatted the
+                ' same way. A zero quantity writes a "54" record with only the label "01" and no
                 ' points.
-                If sFaktor(I1) = "0,000" Then
+                If sFaktor(I1) = FormatNumber(0, 3) Then
                     PrintLine(1, "54", TAB(3), SL(P), TAB(10), SX(I1), TAB(19), "01")
                 Else
                     EinlesenKoordinatenOF()
@@ -319,7 +320,7 @@ Module mdvb21033
         S7(1) = Str(KWX) : S7(1) = Trim(S7(1))
         If myLeft(S7(1), 1) = "-" And Len(S7(1)) < 5 And Len(S7(1)) > 0 Then
             S7(1) = myRight("0000" & myRight(S7(1), Len(S7(1)) - 1), 4)
-            S7(1) = "-" & Str(S7(1))
+            S7(1) = "-" & S7(1)
         ElseIf Len(S7(1)) < 4 And Len(S7(1)) > 0 Then
             S7(1) = myRight("0000" & S7(1), 4)
         End If
@@ -328,7 +329,7 @@ Module mdvb21033
         S7(2) = Str(KWY) : S7(2) = Trim(S7(2))
         If myLeft(S7(2), 1) = "-" And Len(S7(2)) < 5 And Len(S7(2)) > 0 Then
             S7(2) = myRight("0000" & myRight(S7(2), Len(S7(2)) - 1), 4)
-            S7(2) = "-" & Str(S7(2))
+            S7(2) = "-" & S7(2)
         ElseIf Len(S7(2)) < 4 And Len(S7(2)) > 0 Then
             S7(2) = myRight("0000" & S7(2), 4)
         End If
@@ -337,16 +338,16 @@ Module mdvb21033
         S7(3) = Str(KWZ) : S7(3) = Trim(S7(3))
         If myLeft(S7(3), 1) = "-" And Len(S7(3)) < 5 And Len(S7(3)) > 0 Then
             S7(3) = myRight("0000" & myRight(S7(3), Len(S7(3)) - 1), 4)
-            S7(3) = "-" & Str(S7(3))
+            S7(3) = "-" & S7(3)
         ElseIf Len(S7(3)) < 4 And Len(S7(3)) > 0 Then
             S7(3) = myRight("0000" & S7(3), 4)
         End If
         S7(3) = myRight("         " & S7(3), 7)
 
-        S7(4) = Str(KWS) : S7(4) = Trim(S7(4))
+        S7(4) = Str(KWF) : S7(4) = Trim(S7(4))
         If myLeft(S7(4), 1) = "-" And Len(S7(4)) < 5 And Len(S7(4)) > 0 Then
             S7(4) = myRight("0000" & myRight(S7(4), Len(S7(4)) - 1), 4)
-            S7(4) = "-" & Str(S7(4))
+            S7(4) = "-" & S7(4)
         ElseIf Len(S7(4)) < 4 And Len(S7(4)) > 0 Then
             S7(4) = myRight("0000" & S7(4), 4)
         End If
@@ -355,7 +356,7 @@ Module mdvb21033
         S7(5) = Str(KOAY) : S7(5) = Trim(S7(5))
         If myLeft(S7(5), 1) = "-" And Len(S7(5)) < 5 And Len(S7(5)) > 0 Then
             S7(5) = myRight("0000" & myRight(S7(5), Len(S7(5)) - 1), 4)
-            S7(5) = "-" & Str(S7(5))
+            S7(5) = "-" & S7(5)
         ElseIf Len(S7(5)) < 4 And Len(S7(5)) > 0 Then
             S7(5) = myRight("0000" & S7(5), 4)
         End If
@@ -364,7 +365,7 @@ Module mdvb21033
         S7(6) = Str(DW) : S7(6) = Trim(S7(6))
         If myLeft(S7(6), 1) = "-" And Len(S7(6)) < 5 And Len(S7(6)) > 0 Then
             S7(6) = myRight("0000" & myRight(S7(6), Len(S7(6)) - 1), 4)
-            S7(6) = "-" & Str(S7(6))
+            S7(6) = "-" & S7(6)
         ElseIf Len(S7(6)) < 4 And Len(S7(6)) > 0 Then
             S7(6) = myRight("0000" & S7(6), 4)
         End If
