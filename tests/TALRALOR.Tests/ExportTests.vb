@@ -1,6 +1,3 @@
-Imports System.Globalization
-Imports System.IO
-Imports System.Windows.Forms
 Imports Mono.Data.Sqlite
 Imports Xunit
 
