@@ -65,6 +65,10 @@ Public Class Recordset
                 While Leser.Read()
                     Dim Werte(Leser.FieldCount - 1) As Object
                     Leser.GetValues(Werte)
+                    ' REAL columns come as Single; SQLite stores a Double, as ADO hands it over.
+                    For I = 0 To Werte.Length - 1
+                        If TypeOf Werte(I) Is Single Then Werte(I) = Leser.GetDouble(I)
+                    Next
                     Liste.Add(Werte)
                 End While
                 Zeilen = Liste

@@ -61,7 +61,8 @@ Public Class ExportTests
     ' Control values: a negative one zero-padded after the minus, F as typed, KOAY empty. Position
     ' 02.001 has P1A "0" and 01.002 KzLO "0", so neither is in the other file. The outline of
     ' 21.003 is closed back to its first point and takes two 54 records; 01.001 has a zero
-    ' quantity at station 2, which gets one 54 record without points.
+    ' quantity at station 2, which gets one 54 record without points. The heights 10.2 and 10.4 at
+    ' station 40 are ones that a Single cannot keep.
     <Fact>
     Sub VB21003_schreibt_die_Datei()
         Projekt()
@@ -76,14 +77,14 @@ Public Class ExportTests
             "54      1     000001   -3250   1500   -0500   2000    0500   2000    3250   1500",
             "54      1     000002    3250   0750   -3250   0750   -3250   1500",
             "54      1    2050001",
-            "54      1    4000001   -4000   2500   -1000   3000    1000   3000    4000   2500",
+            "54      1    4000001   -4000   2500   -1000  10200    1000  10400    4000   2500",
             "54      1    4000002    4000   1750   -4000   1750   -4000   2500",
             "53      2     0000  02.001 Frostschutzschicht herstellen",
             "54      2     000001   -3250   1500   -0500   2000    0500   2000    3250   1500",
             "54      2     000002    3250   0750   -3250   0750   -3250   1500",
             "54      2    2050001   -3250   1500   -0500   2000    0500   2000    3250   1500",
             "54      2    2050002    3250   0750   -3250   0750   -3250   1500",
-            "54      2    4000001   -4000   2500   -1000   3000    1000   3000    4000   2500",
+            "54      2    4000001   -4000   2500   -1000  10200    1000  10400    4000   2500",
             "54      2    4000002    4000   1750   -4000   1750   -4000   2500",
             "99"}, File.ReadAllLines(PfadVB21003))
     End Sub
@@ -106,7 +107,7 @@ Public Class ExportTests
             "54      1     000001   -3250   1500   -0500   2000    0500   2000    3250   1500",
             "54      1     000002    0000   0000   -3250   0750    3250   0750",
             "54      1    2050001",
-            "54      1    4000001   -1000   3000    1000   3000",
+            "54      1    4000001   -1000  10200    1000  10400",
             "53      2     2500  01.002 Boden lösen und einbauen",
             "54      2     000001   -0500   2000    0500   2000",
             "54      2    2050001   -0500   2000    0500   2000",
