@@ -202,7 +202,7 @@ Module mdVB21003
             ' keeps number, space and text within 40 columns, so a PosNr of 5 leaves 34 for the
             ' text.
             L = Len(PosNr(P)) + Len(PosTxt(P)) + 1
-            If L = 2 Then Exit For
+            If L = 1 Then Exit For
             If L > 40 Then
                 PosTxt(P) = myLeft(PosTxt(P), 39 - Len(PosNr(P)))
             End If
@@ -753,8 +753,9 @@ weiter:     If I1 = Nzeil Then Exit For
             Rcs1.MoveFirst()
 
             ' Every row is scanned, so if several rows match position and station, the last one
-            ' sets sFaktor(I). sFaktor(I) is not cleared first, so a station with no matching row
-            ' keeps the value from the previous position.
+            ' sets sFaktor(I). sFaktor(I) is cleared first, so a station with no matching row does
+            ' not keep the value from the previous position.
+            sFaktor(I) = ""
             For I2 = 1 To Nzeil
                 For Each fld In Rcs1.Fields
                     If fld.Name = "PosNr1" Then
@@ -860,6 +861,8 @@ weiter1:        If I2 = Nzeil Then Exit For
 
         T = 0
         T3 = 0
+        RO = 0
+        RU = 0
 
         frmREB.pbStat.Value = 0
 

@@ -195,9 +195,10 @@ Module mdvb21033
         frmREB.lblStation.Visible = True : frmREB.pbStat.Visible = True
         For P = 1 To APos
             ' PosNr, a space and PosTxt must fit in 40 characters, so a 10-character PosNr leaves
-            ' 29 for the text. A combined length of exactly one character ends the position loop.
+            ' 29 for the text. An empty position, with neither number nor text, ends the position
+            ' loop.
             L = Len(PosNr(P)) + Len(PosTxt(P)) + 1
-            If L = 2 Then Exit For
+            If L = 1 Then Exit For
             If L > 40 Then
                 PosTxt(P) = myLeft(PosTxt(P), 39 - Len(PosNr(P)))
             End If
@@ -461,7 +462,7 @@ Module mdvb21033
     ''' number of positions kept.
     ''' </summary>
     Public Sub EinlesenQ4OF()
-        Rcs.Open("SELECT LfdNr, PosNr, Vorgabe, Faktor, P1A FROM Q400;", DbE, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
+        Rcs.Open("SELECT LfdNr, PosNr, Vorgabe, Faktor, Indi, P1A FROM Q400;", DbE, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
         Nzeil = Rcs.RecordCount
         If Nzeil = 0 Then
             MsgBox("Die Massenermittlung-Tabellen:" & vbCrLf & vbCrLf & "Q4.." & vbCrLf & vbCrLf & "enthalten keine Daten", MsgBoxStyle.Critical, "TORVILIO-QPR-REB: Fehler bei der Erstellung der VB-21.003-Datei")
@@ -633,6 +634,8 @@ Module mdvb21033
             Rcs1.MoveFirst()
             ' This takes the row whose PosNr1 equals the current position, ignoring case, and
             ' whose LaufNr equals the station index. ProfilMenge is stored with three decimals.
+            ' Without such a row the quantity stays empty, not that of the previous position.
+            sFaktor(I1) = ""
             For I2 = 1 To Nzeil
                 For Each fld In Rcs1.Fields
                     If fld.Name = "PosNr1" Then
@@ -898,6 +901,8 @@ Module mdvb21033
     End Sub
 
     Private Sub SuchPunktOF()
+        ' A name not on the line gives 0, not the index found before.
+        GP = 0
         For TT = 1 To AP
             ' Names compare case-insensitively, and the first match wins.
             If LCase(PBz(TT)) = LCase(SuchP) Then

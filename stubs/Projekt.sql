@@ -9,12 +9,13 @@ INSERT INTO Q1 VALUES (1, 0, 'A'), (2, 20.5, 'A'), (3, 40, 'B');
 CREATE TABLE QHKurvenband (StBAnfang REAL, StBEnde REAL, Radius REAL, Parameter REAL);
 INSERT INTO QHKurvenband VALUES (0, 25.5, -450, 0), (25.5, 40, 1000, 125.5);
 
--- KzLO marks the positions of VB 21.003, P1A those of VB 21.033 ('0' or '': none).
-CREATE TABLE Q400 (LfdNr INTEGER, PosNr TEXT, Vorgabe REAL, Faktor REAL, KzLO TEXT, P1A TEXT);
+-- KzLO marks the positions of VB 21.003, P1A those of VB 21.033 ('0' or '': none); Indi 'L'
+-- writes the Vorgabe of VB 21.033 as zero.
+CREATE TABLE Q400 (LfdNr INTEGER, PosNr TEXT, Vorgabe REAL, Faktor REAL, KzLO TEXT, P1A TEXT, Indi TEXT);
 INSERT INTO Q400 VALUES
-  (1, '01.001', 0, 1, 'X', 'X'),
-  (2, '01.002', 2.5, 0.75, '0', 'X'),
-  (3, '02.001', 0, 1, 'X', '0');
+  (1, '01.001', 0, 1, 'X', 'X', '0'),
+  (2, '01.002', 2.5, 0.75, '0', 'X', '0'),
+  (3, '02.001', 0, 1, 'X', '0', '0');
 
 CREATE TABLE PrLv (PosNr TEXT, PosText TEXT);
 INSERT INTO PrLv VALUES

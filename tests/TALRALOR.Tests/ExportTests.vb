@@ -115,6 +115,46 @@ Public Class ExportTests
             "99"}, File.ReadAllLines(PfadVB21033))
     End Sub
 
+    ' Nothing is taken over from the station or position before: station 40 has no lower line
+    ' and is closed from its upper line alone; 02.001 has no quantity row at station 20.5 and so
+    ' keeps its outline there, where 01.001 before it had a zero quantity.
+    <Fact>
+    Sub VB21003_ohne_Unterlinie_oder_Menge()
+        Projekt("DELETE FROM KZLinienGesamtUT WHERE HochWert = 40 AND KzLin2 = 'U';",
+                "DELETE FROM MengenEinzelnUT WHERE PosNr1 = '02.001' AND LaufNr = 2;")
+        SpeichernVorspann()
+        Assert.Equal({
+            "54      1    2050001",
+            "54      1    4000001   -4000   2500   -1000  10200    1000  10400    4000   2500",
+            "54      1    4000002   -4000   2500",
+            "53      2     0000  02.001 Frostschutzschicht herstellen",
+            "54      2     000001   -3250   1500   -0500   2000    0500   2000    3250   1500",
+            "54      2     000002    3250   0750   -3250   0750   -3250   1500",
+            "54      2    2050001   -3250   1500   -0500   2000    0500   2000    3250   1500",
+            "54      2    2050002    3250   0750   -3250   0750   -3250   1500",
+            "54      2    4000001   -4000   2500   -1000  10200    1000  10400    4000   2500",
+            "54      2    4000002   -4000   2500",
+            "99"}, File.ReadAllLines(PfadVB21003).Skip(7))
+    End Sub
+
+    ' Indi "L" writes the Vorgabe of 01.002 as zero; 01.002 has no quantity row at station 20.5
+    ' and keeps its points there; an end point name not on the line (O9) gives 01.001 no points at
+    ' station 40, not those up to the start point O2.
+    <Fact>
+    Sub VB21033_mit_Indi_ohne_Menge_oder_Endpunkt()
+        Projekt("UPDATE Q400 SET Indi = 'L' WHERE PosNr = '01.002';",
+                "DELETE FROM MengenEinzelnUT WHERE PosNr1 = '01.002' AND LaufNr = 2;",
+                "UPDATE QB SET P2E = 'O9' WHERE LfdNr = 1;")
+        SpeichernDA54OF()
+        Assert.Equal({
+            "54      1    2050001",
+            "53      2     0000  01.002 Boden lösen und einbauen",
+            "54      2     000001   -0500   2000    0500   2000",
+            "54      2    2050001   -0500   2000    0500   2000",
+            "54      2    4000001    4000   2500    4000   1500",
+            "99"}, File.ReadAllLines(PfadVB21033).Skip(8))
+    End Sub
+
     <Fact>
     Sub Leerer_tbBereich_endet_ohne_Datei()
         Projekt("DELETE FROM tbBereich;")
