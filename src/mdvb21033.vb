@@ -292,9 +292,9 @@ Module mdvb21033
         End If
         Rcs.MoveFirst()
         For Each fld In Rcs.Fields
-            If fld.Name = "Bereich" Then Ber = CStr(fld.Value) : WertFld234 = WertFld234 + 1
-            If fld.Name = "ProjektNr" Then ProjNr = CStr(fld.Value) : WertFld234 = WertFld234 + 1
-            If fld.Name = "ProjektText" Then ProjTxt = CStr(fld.Value) : WertFld234 = WertFld234 + 1
+            If fld.Name = "Bereich" Then Ber = fld.Value : WertFld234 = WertFld234 + 1
+            If fld.Name = "ProjektNr" Then ProjNr = fld.Value : WertFld234 = WertFld234 + 1
+            If fld.Name = "ProjektText" Then ProjTxt = fld.Value : WertFld234 = WertFld234 + 1
             If WertFld234 = 3 Then
                 WertFld234 = 0
                 Exit For
