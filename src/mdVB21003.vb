@@ -55,23 +55,23 @@ Module mdVB21003
     Dim S9(50) As String
     Dim SP(50) As String
     Dim Q4Art(500) As String
-    Dim StaA(20) As Double
-    Dim StaE(20) As Double
-    Dim Par(20) As Double
-    Dim Rad(20) As Double
-    Dim StaAS(20) As String
-    Dim StaES(20) As String
-    Dim RadS(20) As String
-    Dim ParS(20) As String
-    Dim SL(50) As String
-    Dim SV(50) As String
-    Dim SF(50) As String
-    Dim FaktorZ(50) As Double
-    Dim PosLNrNeu(50) As String
-    Dim PNA(50) As String
-    Dim PosNr(50) As String
-    Dim PosTxt(50) As String
-    Dim VorgabeZ(50) As Double
+    Dim StaA(Nkv) As Double
+    Dim StaE(Nkv) As Double
+    Dim Par(Nkv) As Double
+    Dim Rad(Nkv) As Double
+    Dim StaAS(Nkv) As String
+    Dim StaES(Nkv) As String
+    Dim RadS(Nkv) As String
+    Dim ParS(Nkv) As String
+    Dim SL(Npos) As String
+    Dim SV(Npos) As String
+    Dim SF(Npos) As String
+    Dim FaktorZ(Npos) As Double
+    Dim PosLNrNeu(Npos) As String
+    Dim PNA(Npos) As String
+    Dim PosNr(Npos) As String
+    Dim PosTxt(Npos) As String
+    Dim VorgabeZ(Npos) As Double
     Dim BGO() As String
     Dim BGU() As String
     Dim AStat As Integer

@@ -71,11 +71,11 @@ Module mdvb21033
     Private P4() As String
     Private SPBz() As String
     Private ZPBz() As String
-    Private FaktorZ(50) As Double
-    Private PosLNrNeu(50) As String
-    Private PNA(50) As String
-    Private PosNr(50) As String
-    Private PosTxt(50) As String
+    Private FaktorZ(mdPublicDim.Npos) As Double
+    Private PosLNrNeu(mdPublicDim.Npos) As String
+    Private PNA(mdPublicDim.Npos) As String
+    Private PosNr(mdPublicDim.Npos) As String
+    Private PosTxt(mdPublicDim.Npos) As String
     Private Q4Art(500) As String
     Private SX(500) As String
     Private SY(100) As String
@@ -83,18 +83,18 @@ Module mdvb21033
     Private S7(50) As String
     Private S9(50) As String
     Private SP(50) As String
-    Private StaA(20) As Double
-    Private StaE(20) As Double
-    Private Par(20) As Double
-    Private Rad(20) As Double
-    Private StaAS(20) As String
-    Private StaES(20) As String
-    Private ParS(20) As String
-    Private RadS(20) As String
-    Private SL(50) As String
-    Private SV(50) As String
-    Private SF(50) As String
-    Private VorgabeZ(50) As Double
+    Private StaA(mdPublicDim.Nkv) As Double
+    Private StaE(mdPublicDim.Nkv) As Double
+    Private Par(mdPublicDim.Nkv) As Double
+    Private Rad(mdPublicDim.Nkv) As Double
+    Private StaAS(mdPublicDim.Nkv) As String
+    Private StaES(mdPublicDim.Nkv) As String
+    Private ParS(mdPublicDim.Nkv) As String
+    Private RadS(mdPublicDim.Nkv) As String
+    Private SL(mdPublicDim.Npos) As String
+    Private SV(mdPublicDim.Npos) As String
+    Private SF(mdPublicDim.Npos) As String
+    Private VorgabeZ(mdPublicDim.Npos) As Double
     Private XE(500) As Double
     Private YE(100) As Double
     Private ZE(100) As Double
